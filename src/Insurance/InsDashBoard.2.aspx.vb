@@ -83,7 +83,7 @@ Partial Class Insurance_InsDashBoard
                 ' Only a positive total gets a link attribute, so an empty bar offers no
                 ' drill-down. Comparing the Object result with 0 needs late binding (Option Strict
                 ' Off).
-                If objRequest > 0 Then
+                If Not IsDBNull(objRequest) AndAlso objRequest > 0 Then
 
                     sXml.Append("<set color='008ee4' name='Request'   value='" & objRequest & "' toolText='Request' showName='0' link='j-yourfun1-requestDashBoard' />")
                 Else
@@ -94,7 +94,7 @@ Partial Class Insurance_InsDashBoard
             Dim objCheck As Object
             objCheck = objDataVarify.Compute("sum(chk)", "")
             If IsNothing(objCheck) = False Then
-                If objCheck > 0 Then
+                If Not IsDBNull(objCheck) AndAlso objCheck > 0 Then
 
                     sXml.Append("<set color='FFD700' name='Process'  value='" & objCheck & "' toolText='Process' showName='0' link='j-yourfun2-checkDashBoard'/>")
                 Else
@@ -104,7 +104,7 @@ Partial Class Insurance_InsDashBoard
             Dim objAck As Object
             objAck = objDataVarify.Compute("sum(Ack)", "")
             If IsNothing(objAck) = False Then
-                If objAck > 0 Then
+                If Not IsDBNull(objAck) AndAlso objAck > 0 Then
 
                     sXml.Append("<set color='#BEF781' name='Acknowledge'  value='" & objAck & "' toolText='Acknowledge' showName='0'  link='j-yourfun3-AcknowledgeDashBoard' />")
                 Else
@@ -114,7 +114,7 @@ Partial Class Insurance_InsDashBoard
             Dim objReturn As Object
             objReturn = objDataVarify.Compute("sum(Ret)", "")
             If IsNothing(objReturn) = False Then
-                If objReturn > 0 Then
+                If Not IsDBNull(objReturn) AndAlso objReturn > 0 Then
                     sXml.Append("<set color='33CC33' name='Return'  value='" & objReturn & "' toolText='Return' showName='0'  link='j-yourfun4-returnDashBoard' />")
                 Else
                     sXml.Append("<set color='33CC33' name='Return'  value='0' toolText='Return' showName='0'  />")

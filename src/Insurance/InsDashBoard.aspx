@@ -1,5 +1,5 @@
 <%@Page Title="" Language="VB" MasterPageFile="~/Insurance/InsHome.master" AutoEventWireup="false"
-    CodeFile="InsDashBoard.aspx.vb" Inherits="Insurance_InsDashBoard"
+    CodeBehind="InsDashBoard.aspx.vb" Inherits="Insurance_InsDashBoard"
     EnableEventValidation="false" %>
 
 <%@ Register Src="~/UIComponents/Alerts.ascx" TagPrefix="Uc1" TagName="Alerts" %>
@@ -10,8 +10,8 @@
            $(document).ready(function(){        
             $('#txtfrm').val('<%=DateTime.Today.ToString("dd/MM/yyyy") %>');
             $('#txtTDate').val('<%=DateTime.Today.ToString("dd/MM/yyyy") %>');
-            $('#DoctorContentPlaceHolder_txtfrm').val('<%=DateTime.Today.ToString("dd/MM/yyyy") %>');
-            $('#DoctorContentPlaceHolder_txtto').val('<%=DateTime.Today.ToString("dd/MM/yyyy") %>');
+            $('#<%=txtfrm.ClientID%>').val('<%=DateTime.Today.ToString("dd/MM/yyyy") %>');
+            $('#<%=txtto.ClientID%>').val('<%=DateTime.Today.ToString("dd/MM/yyyy") %>');
         });
                function GetData() {
                    try {

@@ -169,7 +169,7 @@ Partial Public Class Insurance_InsDashBoard
             BindClinic()
             BindCustomer()
             BindCategory()
-            RunScript("$('#DoctorContentPlaceHolder_btnIF').click();", True)
+            RunScript("$('#" & btnIF.ClientID & "').click();", True)
 
         End If
 

@@ -89,9 +89,8 @@ Partial Class Insurance_InsDashBoard
     Protected Sub btnIFRejShow_ServerClick(ByVal sender As Object, ByVal e As EventArgs) Handles btnIFRejShow.ServerClick
 
         DrawDashboardIFRejection(hdngroupkey.Value, "IN", 1)
-        ' The DoctorContentPlaceHolder_ prefix is the client id ASP.NET gives controls in that
-        ' placeholder; renaming it breaks this selector.
-        RunScript("$('#DoctorContentPlaceHolder_btnIF').click();", True)
+        ' The client id comes from the control, so the selector holds on every host.
+        RunScript("$('#" & btnIF.ClientID & "').click();", True)
     End Sub
     Protected Sub btnreload_ServerClick(ByVal sender As Object, ByVal e As EventArgs) Handles btnreload.ServerClick
         objGenFun.CheckSession()
