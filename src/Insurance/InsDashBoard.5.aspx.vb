@@ -73,7 +73,7 @@ Partial Class Insurance_InsDashBoard
                     End If
                 End If
                 Dim COPAY As Object = _DtReceived.Compute("SUM(Copay)", "")
-                If Not IsNothing(COPAY) Then
+                If Not IsDBNull(COPAY) Then
                     If COPAY > 0 Then
                         _strSql.Append("<set color='FFA500' name='Total paid'  value='" & COPAY & "' toolText='" & COPAY & "' showName='0' link='j-LoadingRejectionReasonReport-RejectionS-All' />")
                     Else
@@ -83,7 +83,7 @@ Partial Class Insurance_InsDashBoard
                     _strSql.Append("<set color='FFA500' name='Total paid'  value='0' toolText='0' showName='0' />")
                 End If
                 rejection = _DtReceived.Compute("SUM(Rej)", "Copay=0")
-                If Not IsNothing(rejection) Then
+                If Not IsDBNull(rejection) Then
                     If rejection > 0 Then
                         _strSql.Append("<set color='990033' name='Fully Rejected'  value='" & rejection & "' toolText='" & rejection & "' showName='0' link='j-LoadingRejectionReasonReport-RejectionS-All' />")
                     Else
@@ -93,7 +93,7 @@ Partial Class Insurance_InsDashBoard
                     _strSql.Append("<set color='990033' name='Fully Rejected'  value='0' toolText='0' showName='0' />")
                 End If
                 total = _DtReceived.Compute("SUM(Rej)", "Copay<>0")
-                If Not IsNothing(total) Then
+                If Not IsDBNull(total) Then
                     If total > 0 Then
                         _strSql.Append("<set color='#BEF781' name='Partial Rejection'  value='" & total & "' toolText='" & total & "' showName='0' link='j-LoadingRejectionReasonReport-RejectionS-All' />")
                     Else
