@@ -10,6 +10,7 @@ Public Class DashboardTests
         Assert.Contains("id='divInsSubmittedClaimBIlls'", objSite.Html)
         Assert.DoesNotContain("id='divInsResubFilesStatus'", objSite.Html)
         Assert.Contains("LoadProcedureDetailsChart();LoadSurgeryDetailsChart();LoadPreapprovalDetailsChart();LoadFilesDetailsChart();LoadSubmissionRsbmissionDetailsChart();LoadRejectedDetailsChart();", objSite.Html)
+        Assert.Matches("id=""ctl00_DoctorContentPlaceHolder_divButtons""[^>]*display:block", objSite.Html)
         Assert.Contains("btnNext", objSite.Html)
         Assert.DoesNotContain("btnPrev", objSite.Html)
 

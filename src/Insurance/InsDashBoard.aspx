@@ -139,7 +139,8 @@
             </div>
             <input type="hidden" id="hidLastCount" value="-1" />
             <input type="hidden" id="hidCurpage" runat="server" />
-            <div id="divButtons" runat="server" class="DivButtonClass" style="display: none; border-color: brown;">
+            <%-- Its style is set on every draw, so it keeps none in view state: Mono's Style.Add skips a value its stale copy of the markup's style already holds. --%>
+            <div id="divButtons" runat="server" class="DivButtonClass" style="display: none; border-color: brown;" enableviewstate="false">
                 <input type="button" value="Next" id="btnNext" class="NewButton" runat="server" />
                 <input type="button" value="Prev" id="btnPrev" class="NewButton" runat="server" />
                 <input type="button" id="btnIF" style="display: none" value="IF" runat="server" />

@@ -47,9 +47,10 @@ Partial Public Class Insurance_InsDashBoard
                 TotCnt = dtDashBoard.Rows.Count
 
                 ' The paging buttons only appear when there are more than six panels, because six
-                ' fit on one page.
+                ' fit on one page. Mono's Style.Remove leaves the markup's display:none in the
+                ' rendered style, so the buttons are shown by setting display instead.
                 If TotCnt > 6 Then
-                    divButtons.Style.Remove("display")
+                    divButtons.Style.Add("display", "block")
                 Else
                     divButtons.Style.Add("display", "none")
                 End If
