@@ -96,6 +96,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return objDb.GetDataTable("SELECT file_name AS ""FILENAME"", fstatus AS ""FSTATUS"", netamt AS ""NETAMT"", rec_count AS ""REC_COUNT"" FROM eclaim_file WHERE upload_date BETWEEN @from AND @to", "from", dFrom, "to", dTo)
         End Function
 
+        ''' <summary>
+        ''' The same rows, for the resubmitted-files chart.
+        ''' </summary>
         Public Function GetFileuploadedDetailsEcliam(ByVal dFrom As Date, ByVal dTo As Date) As DataTable
             Return GetUploadedFilesEcliam(dFrom, dTo)
         End Function
