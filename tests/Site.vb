@@ -12,7 +12,7 @@ Imports Xunit
 ''' <summary>
 ''' The site as the README starts it, its database, and a signed-in browser session.
 ''' </summary>
-Partial Public Class Site
+Public Class Site
     Public Shared ReadOnly Root As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("DASHBOARD_PORT"), "8080")
     Public Const Page As String = "/Insurance/InsDashBoard.aspx"
     Public Shared ReadOnly LogFile As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../src/App_Data/ErrorLog.txt"))
@@ -92,9 +92,7 @@ Partial Public Class Site
     Public Shared Function Range(ByVal sFrom As String, ByVal sTo As String) As Dictionary(Of String, String)
         Return New Dictionary(Of String, String) From {{"fromDate", sFrom}, {"toDate", sTo}}
     End Function
-End Class
 
-Partial Public Class Site
     ''' <summary>
     ''' Puts in a claim line and its remittances, first to latest, each as date, paid, rejected and
     ''' denial code.
@@ -102,7 +100,7 @@ Partial Public Class Site
     Public Shared Sub Claim(ByVal sBill As String, ByVal sBillDate As String, ByVal nBilled As Decimal, ByVal sDoctor As String, ByVal sModule As String, ByVal sClinic As String, ByVal sCustomer As String, ParamArray Remittances() As Object)
         Db("INSERT INTO claim_line (bill_no, bill_date, net_amount, doc_code, module, mh_code, cu_code) VALUES (@b, @d::date, @n, @doc, @m, @c, @cu)", "b", sBill, "d", sBillDate, "n", nBilled, "doc", sDoctor, "m", sModule, "c", sClinic, "cu", sCustomer)
         For i As Integer = 0 To Remittances.Length - 1 Step 4
-            Db("INSERT INTO remittance SELECT max(line_id), @no, @d::date, @p, @r, @den FROM claim_line", "no", i, "d", Remittances(i), "p", Remittances(i + 1), "r", Remittances(i + 2), "den", Remittances(i + 3))
+            Db("INSERT INTO remittance SELECT max(line_id), @no, @d::date, @p, @r, @den FROM claim_line", "no", i \ 4 + 1, "d", Remittances(i), "p", Remittances(i + 1), "r", Remittances(i + 2), "den", Remittances(i + 3))
         Next
     End Sub
 End Class
