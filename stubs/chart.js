@@ -10,7 +10,7 @@ function RenderChart(sXml, target) {
     var chart = $('<div class="chart"></div>').append($('<div class="chart-caption"></div>').text(graph.attr('xAxisName') || ''));
     sets.each(function () {
         var set = $(this), value = parseFloat(set.attr('value')) || 0;
-        var color = (set.attr('color') || '888888').replace(/^background:\s*|\s*!important$/g, '');
+        var color = set.attr('color') || '888888';
         var bar = $('<div class="chart-bar" style="display: inline-block; vertical-align: bottom; margin: 2px 6px; text-align: center;"></div>')
             .attr('title', set.attr('toolText'))
             .append($('<div class="chart-value"></div>').text(set.attr('value')))

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Xml.Linq
 Imports Xunit
 
 Public Class ChartDataTests
@@ -28,9 +29,10 @@ Public Class ChartDataTests
 
     <Fact>
     Public Sub PreapprovalCountsEachStatus()
-        Site.Db("INSERT INTO pre_request VALUES ('Q1', '2004-02-01', 'N'), ('Q2', '2004-02-01', 'Q'), ('Q3', '2004-02-02', 'Q'), ('Q4', '2004-02-01', 'D'), ('Q5', '2004-03-01', 'N')")
+        Site.Db("INSERT INTO pre_request VALUES ('Q1', '2004-02-01', 'N'), ('Q2', '2004-02-01', 'Q'), ('Q3', '2004-02-02', 'Q'), ('Q4', '2004-02-01', 'D'), ('Q5', '2004-03-01', 'N'), ('Q6', '2004-02-01', 'W')")
         Dim sXml As String = objSite.Method("LoadPreapprovalChart", Site.Range("01/02/2004", "28/02/2004"))
-        Assert.Equal({"1", "2", "1", "0"}, {Site.Bar(sXml, "Pending"), Site.Bar(sXml, "Ext.QueryAsked"), Site.Bar(sXml, "Ext.QueryReplied"), Site.Bar(sXml, "Approved")})
+        Assert.Equal({"1", "2", "1", "0", "1"}, {Site.Bar(sXml, "Pending"), Site.Bar(sXml, "Ext.QueryAsked"), Site.Bar(sXml, "Ext.QueryReplied"), Site.Bar(sXml, "Approved"), Site.Bar(sXml, "Ext.QuerySubmitted")})
+        Assert.Equal("graph", XElement.Parse(sXml).Name)
     End Sub
 
     <Fact>
@@ -45,6 +47,14 @@ Public Class ChartDataTests
     End Sub
 
     <Fact>
+    Public Sub FilesWithNoAmountOrClaimsKeepTheirBars()
+        Site.Db("INSERT INTO eclaim_file VALUES ('Z1', '2008-02-01', '0', 0, 0), ('Z2', '2008-02-01', '1', 0, 0)")
+        For Each sChart As String In {"LoadFilesChart", "LoadResubFilesChart"}
+            Assert.Equal(3, XElement.Parse(objSite.Method(sChart, Site.Range("01/02/2008", "28/02/2008"))).Elements("set").Count)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub RejectedChartClassifiesEachBill()
         Site.Claim("PAID", "2006-02-01", 100, "", "OP", "", "", "2006-02-10", 100, 0, "")
         Site.Claim("PAID", "2006-02-01", 50, "", "OP", "", "", "2006-02-10", 0, 50, "MNEC", "2006-02-20", 50, 0, "")
@@ -53,6 +63,7 @@ Public Class ChartDataTests
         Site.Claim("LATER", "2006-03-01", 90, "", "OP", "", "", "2006-03-10", 0, 90, "CODE")
         Dim sXml As String = objSite.Method("LoadRejectedChart", Site.Range("01/02/2006", "28/02/2006"))
         Assert.Equal({"3", "1", "1", "1"}, {Site.Bar(sXml, "Total Bills"), Site.Bar(sXml, "Fully paid"), Site.Bar(sXml, "Fully rejected"), Site.Bar(sXml, "partially paid")})
+        Assert.Equal("graph", XElement.Parse(sXml).Name)
     End Sub
 
     <Fact>

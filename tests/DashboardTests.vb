@@ -64,5 +64,6 @@ Public Class DashboardTests
         Dim objSite As Site = Site.SignIn("lists")
         Assert.Equal("InsProcedureStatus,ExpHospitalDetails,", objSite.Method("DrawDashboardNew", New Dictionary(Of String, String)))
         Assert.Equal("InitialRejectionDetails,FinalRejectionDetails,", objSite.Method("DrawDashboardIF", New Dictionary(Of String, String)))
+        Assert.Equal("", Site.SignIn("nogroup").Method("DrawDashboardIF", New Dictionary(Of String, String)))
     End Sub
 End Class

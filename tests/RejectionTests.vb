@@ -1,20 +1,23 @@
 Imports System.IO
+Imports System.Xml.Linq
 Imports Xunit
 
 ''' <summary>
 ''' Rejection analysis, filter lists and expiry panels. The claims: B1 (doctor D1, OP, clinic M1,
 ''' customer C1) rejected in full at its first remittance and 40 of 100 at its latest; B2 (D2, IP,
-''' M2, customer O'B) 50 of 200 at its only one; B3 (D1, OP, M1, O'B) paid in full.
+''' M2, customer O'B) 50 of 200 at its only one; B3 (D1, OP, M1, O'B) paid in full; B4 (D2), a year later,
+''' rejected in full.
 ''' </summary>
 Public Class RejectionTests
     Private objSite As Site
 
     Shared Sub New()
-        Site.Db("INSERT INTO speciality VALUES ('SP1', 'Cardiology'), ('SP2', 'Orthopaedics'); INSERT INTO doctor VALUES ('D1', 'ann lee', 'SP1', 'REG1', '0501', CURRENT_DATE + 3), ('D2', 'bo chan', 'SP2', 'REG2', '0502', CURRENT_DATE + 30)")
+        Site.Db("INSERT INTO speciality VALUES ('SP1', 'Cardiology'), ('SP2', 'Children''s Bones & Joints'); INSERT INTO doctor VALUES ('D1', 'ann lee', 'SP1', 'REG1', '0501', CURRENT_DATE + 3), ('D2', 'bo chan', 'SP2', 'REG2', '0502', CURRENT_DATE + 30)")
         Site.Db("INSERT INTO denial VALUES ('MNEC', 'Medical'), ('CODE', 'Coding'); INSERT INTO multi_hospital VALUES ('M1', 'North Clinic'), ('M2', 'South Clinic'); INSERT INTO customer VALUES ('C1', 'Alpha Insurance'), ('O''B', 'Beta Cover')")
         Site.Claim("B1", "2010-01-10", 100, "D1", "OP", "M1", "C1", "2010-02-05", 0, 100, "MNEC", "2010-03-05", 60, 40, "MNEC")
         Site.Claim("B2", "2010-01-20", 200, "D2", "IP", "M2", "O'B", "2010-02-10", 150, 50, "CODE")
         Site.Claim("B3", "2010-02-15", 50, "D1", "OP", "M1", "O'B", "2010-03-01", 50, 0, "")
+        Site.Claim("B4", "2011-01-10", 70, "D2", "IP", "M2", "C1", "2011-02-05", 0, 70, "CODE")
         Site.Group("rejection", "InsProcedureStatus", "ExpDoctorDetails", "InitialRejectionDetails", "FinalRejectionDetails", "InitialRejectionTrendAnalysis", "NonRecoverableClaimSummery")
         Site.Group("mainonly", "InsProcedureStatus", "ExpHospitalDetails")
     End Sub
@@ -52,12 +55,16 @@ Public Class RejectionTests
         Assert.Equal({"350.00", "260.00", "0", "90.00"}, {Site.Bar(sXml, "Total Billed"), Site.Bar(sXml, "Total paid"), Site.Bar(sXml, "Fully Rejected"), Site.Bar(sXml, "Partial Rejection")})
         sXml = objSite.Method("LoadEMRRejectionSummaryChart", Params("Bill"), "?DoCode=D2")
         Assert.Equal({"0", "0"}, {Site.Bar(sXml, "Total Billed"), Site.Bar(sXml, "Total paid")})
+        sXml = objSite.Method("LoadEMRRejectionSummaryChart", Params("Remittance", "fromDate", "01/02/2011", "toDate", "28/02/2011"))
+        Assert.Equal({"70.00", "0"}, {Site.Bar(sXml, "Fully Rejected"), Site.Bar(sXml, "Partial Rejection")})
     End Sub
 
     <Fact>
     Public Sub SpecialityRejectionBySpeciality()
         Dim sXml As String = objSite.Method("LoadSpecialityBasedRejectionChart", Params("Remittance"))
-        Assert.Equal({"40.00", "50.00", "90.00"}, {Site.Bar(sXml, "Cardiology"), Site.Bar(sXml, "Orthopaedics"), Site.Bar(sXml, "Total")})
+        Dim objChart As XElement = XElement.Parse(sXml)
+        Assert.Equal({"Cardiology", "Children's Bones & Joints", "Total"}, objChart.Elements("set").Select(Function(s) s.@name))
+        Assert.Equal({"40.00", "50.00", "90.00"}, objChart.Elements("set").Select(Function(s) s.@value))
         Assert.Contains("link='j-LoadingRejectionReasonReport-RejectionSP-SP1'", sXml)
     End Sub
 
@@ -149,7 +156,11 @@ Public Class RejectionTests
         Assert.Contains("LoadInitialRejectionDetailsChart();LoadFinalRejectionDetailsChart();LoadInitialRejectionTrendAnalysisChart();LoadNonRecoverableClaimSummery();", objSite.Html)
         Assert.Matches("name=""ctl00\$DoctorContentPlaceHolder\$txtfrm""[^>]*value=""" & DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InstalledUICulture), objSite.Html)
         Assert.Contains("$('#ctl00_DoctorContentPlaceHolder_btnIF').click();", objSite.Html)
+        Assert.DoesNotContain("id='divInsProcedureStatus'", objSite.Html)
         objSite.Postback("btnIFRejShow", "hdnbasedon", "Bill", "hdnamounttype", "Claim Amount")
         Assert.Contains("Final Rejection Based On Bill</h1>", objSite.Html)
+        objSite = Site.SignIn("mainonly")
+        objSite.Postback("btnIFRejShow", "hdngroupkey", "rejection", "hdnbasedon", "Bill")
+        Assert.DoesNotContain("Final Rejection Based On Bill</h1>", objSite.Html)
     End Sub
 End Class

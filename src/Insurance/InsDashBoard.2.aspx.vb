@@ -259,9 +259,9 @@ Partial Class Insurance_InsDashBoard
 
             If IsNothing(RowQuerySub) = False Then
                 If RowQuerySub.Count > 0 Then
-                    sXml.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted'  value='" & RowQuerySub.Count & "' toolText='External Query Submitted' showName='0'  link='j-yourfunctionname8-ExterQuerySubDashBoard' />")
+                    sXml.Append("<set color='CCCCCC' name='Ext.QuerySubmitted'  value='" & RowQuerySub.Count & "' toolText='External Query Submitted' showName='0'  link='j-yourfunctionname8-ExterQuerySubDashBoard' />")
                 Else
-                    sXml.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted'  value='0' toolText='External Query Submitted' showName='0'   />")
+                    sXml.Append("<set color='CCCCCC' name='Ext.QuerySubmitted'  value='0' toolText='External Query Submitted' showName='0'   />")
                 End If
             End If
             sXml.Append("</graph>")
@@ -387,9 +387,9 @@ Partial Class Insurance_InsDashBoard
             RowQuerySub = objDataProc.Select("INS_STATUS='W'")
             If IsNothing(RowQuerySub) = False Then
                 If RowQuerySub.Count > 0 Then
-                    sXml.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted'  value='" & RowQuerySub.Count & "' toolText='External Query Submitted' showName='0'   link='j-LoadingSurgeryResub-ExtQuerySubmittedSDashBoard' />")
+                    sXml.Append("<set color='CCCCCC' name='Ext.QuerySubmitted'  value='" & RowQuerySub.Count & "' toolText='External Query Submitted' showName='0'   link='j-LoadingSurgeryResub-ExtQuerySubmittedSDashBoard' />")
                 Else
-                    sXml.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted'  value='" & RowQuerySub.Count & "' toolText='External Query Submitted' showName='0' />")
+                    sXml.Append("<set color='CCCCCC' name='Ext.QuerySubmitted'  value='" & RowQuerySub.Count & "' toolText='External Query Submitted' showName='0' />")
                 End If
             End If
             sXml.Append("</graph>")

@@ -165,10 +165,9 @@ Partial Class Insurance_InsDashBoard
 				dtpreApprovalb = preApprovalb.Select("PREREQSTATUS='W'")
 				If IsNothing(dtpreApprovalb) = False Then
 					If dtpreApprovalb.Count > 0 Then
-						sb.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted'   value='" + dtpreApprovalb.Count.ToString + "' toolText='External Query Submitted' showName='0' link='j-LoadingPreaproval9-ExterQuerySubmittedPrDashBoard' />")
-						sb.Append("</graph>")
+						sb.Append("<set color='CCCCCC' name='Ext.QuerySubmitted'   value='" + dtpreApprovalb.Count.ToString + "' toolText='External Query Submitted' showName='0' link='j-LoadingPreaproval9-ExterQuerySubmittedPrDashBoard' />")
 					Else
-						sb.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted' value='" + dtpreApprovalb.Count.ToString + "'  toolText='External Query Submitted' showName='0' />")
+						sb.Append("<set color='CCCCCC' name='Ext.QuerySubmitted' value='" + dtpreApprovalb.Count.ToString + "'  toolText='External Query Submitted' showName='0' />")
 					End If
 				End If
 
@@ -255,6 +254,8 @@ Partial Class Insurance_InsDashBoard
 					dtNotApprovedDataSum = dsetWaiting.Compute("Sum(NETAMT)", "FSTATUS<>'1'")
 					If dtNotApprovedDataSum > 0 Then
 						sb.Append("<set color='FF4500' name=' Amount'  value='" & dtNotApprovedDataSum & "' toolText=' Amount' showName='0' link='j-LoadingFilesNotAttData-FilesData' />")
+					Else
+						sb.Append("<set color='FF4500' name=' Amount'  value='" & dtNotApprovedDataSum & "' toolText=' Amount' showName='0'  />")
 					End If
 				Else
 					sb.Append("<set color='FF4500' name=' Amount'  value='" & dtNotApprovedSizeS & "' toolText=' Amount' showName='0'  />")
@@ -265,6 +266,9 @@ Partial Class Insurance_InsDashBoard
 					Dim dtNotApprovedSizeClaimsSum As Object = dsetWaiting.Compute("SUM(REC_COUNT)", "FSTATUS<>'1'")
 					If dtNotApprovedSizeClaimsSum > 0 Then
 						sb.Append("<set color='990033' name='No Of Claims'  value='" & dtNotApprovedSizeClaimsSum & "' toolText='No Of Claims' showName='0' link='j-LoadingFilesDataResub-Files' />")
+						sb.Append("</graph>")
+					Else
+						sb.Append("<set color='990033' name='No Of Claims'  value='" & dtNotApprovedSizeClaimsSum & "' toolText='No Of Claims' showName='0' />")
 						sb.Append("</graph>")
 					End If
 				Else
@@ -434,10 +438,8 @@ Partial Class Insurance_InsDashBoard
 			If IsNothing(dtbPartiallyPaid) = False Then
 				If dtbPartiallyPaid.Count > 0 Then
 					sb.Append("<set color='#BEF781' name='partially paid'  value='" & dtbPartiallyPaid.Count & "' toolText='partially paid' showName='0' />")
-					sb.Append("</graph>")
 				Else
 					sb.Append("<set color='#BEF781' name='partially paid'  value='" & dtbPartiallyPaid.Count & "' toolText='partially paid' showName='0' />")
-					sb.Append("</graph>")
 				End If
 			Else
 				sb.Append("<set color='#BEF781' name='partially paid'  value='" & dtbPartiallyPaid.Count & "' toolText='partially paid' showName='0' />")

@@ -169,7 +169,7 @@ Partial Class Insurance_InsDashBoard
 
                 If total > 0 Then
                     totSubGroup = objDt.Compute("sum(SubAmt)", "")
-                    If totSubGroup > 0 Then
+                    If Not IsDBNull(totSubGroup) AndAlso totSubGroup > 0 Then
 
                         strXml.Append("<set color='990033' name='Submitted Amount'  value='" & totSubGroup & "' toolText='Submitted Amount' showName='0' link='j-LoadingRAFiles-RAFiles'/>")
 
@@ -289,6 +289,8 @@ Partial Class Insurance_InsDashBoard
 
                         strXml.Append("<set color='#BEF781' name='ReSubmitted Amount'  value='" & TotReAmt & "' toolText='ReSubmitted Amount' showName='0' link='j-LoadingRFiles-RFiles'/>")
 
+                    Else
+                        strXml.Append("<set color='#BEF781' name='ReSubmitted Amount'  value='" & TotReAmt & "' toolText='ReSubmitted Amount' showName='0' />")
                     End If
 
                 Else
@@ -304,6 +306,9 @@ Partial Class Insurance_InsDashBoard
 
                         strXml.Append("<set color='FFDC00' name='No Of Claims'  value='" & TotClaims & "' toolText='No Of Claims' showName='0' link='j-LoadingRFiles-RFiles'/>")
 
+                        strXml.Append("</graph>")
+                    Else
+                        strXml.Append("<set color='FFDC00' name='No Of Claims'  value='" & TotClaims & "' toolText='No Of Claims' showName='0' />")
                         strXml.Append("</graph>")
                     End If
 

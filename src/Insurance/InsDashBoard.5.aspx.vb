@@ -160,7 +160,7 @@ Partial Class Insurance_InsDashBoard
             If _DtApprove.Rows.Count > 0 Then
 
                 For Each ROW1 As DataRow In _DtApprove.Rows
-                    _strSql.Append("<set name='" & ROW1("Spc_desc").ToString.Trim & "'  value='" & ROW1("RejectedAmt").ToString.Trim & "' toolText='" & StrConv(ROW1("RejectedAmt"), VbStrConv.ProperCase) & "' showName='0' link='j-LoadingRejectionReasonReport-RejectionSP-" & ROW1("sp_code").ToString.Trim & "' />")
+                    _strSql.Append("<set name='" & HttpUtility.HtmlEncode(ROW1("Spc_desc").ToString.Trim) & "'  value='" & ROW1("RejectedAmt").ToString.Trim & "' toolText='" & StrConv(ROW1("RejectedAmt"), VbStrConv.ProperCase) & "' showName='0' link='j-LoadingRejectionReasonReport-RejectionSP-" & ROW1("sp_code").ToString.Trim & "' />")
                 Next
 
                 Dim total As Object = _DtApprove.Compute("SUM(RejectedAmt)", "")

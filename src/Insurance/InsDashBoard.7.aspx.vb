@@ -18,7 +18,7 @@ Partial Class Insurance_InsDashBoard
     ''' </summary>
     <WebMethod()>
     Public Shared Function DrawDashboardIF(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim dtSettings As DataTable
+        Dim dtSettings As New DataTable
         Dim dt1 As DataTable
         Dim strresult As String
         Dim objGenFun As New GenFunction()
@@ -88,7 +88,9 @@ Partial Class Insurance_InsDashBoard
 
     Protected Sub btnIFRejShow_ServerClick(ByVal sender As Object, ByVal e As EventArgs) Handles btnIFRejShow.ServerClick
 
-        DrawDashboardIFRejection(hdngroupkey.Value, "IN", 1)
+        ' The group is looked up for the session's user; the posted hidden field can be changed.
+        Dim dt1 As DataTable = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL().GetGroupCodeForUser(Session("UserCode"), Session("HoCode"))
+        If Not IsNothing(dt1) AndAlso dt1.Rows.Count > 0 Then DrawDashboardIFRejection(dt1.Rows(0)("GRP_KEY"), "IN", 1)
         ' The client id comes from the control, so the selector holds on every host.
         RunScript("$('#" & btnIF.ClientID & "').click();", True)
     End Sub
@@ -97,8 +99,6 @@ Partial Class Insurance_InsDashBoard
         RunScript("$('#divLoadMessage').html('Refreshing....');", False)
         Dim dt1 As DataTable = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL().GetGroupCodeForUser(Session("UserCode"), Session("HoCode"))
         If Not IsNothing(dt1) AndAlso dt1.Rows.Count > 0 Then
-            ' Kept in the hidden field so btnIFRejShow reads the group key back on its postback
-            ' without querying again.
             hdngroupkey.Value = dt1.Rows(0)("GRP_KEY")
             DrawDashboard(dt1.Rows(0)("GRP_KEY"), "IN", nDashPgCount)
         End If

@@ -277,6 +277,10 @@ Partial Public Class Insurance_InsDashBoard
                     ElseIf dtDashBoard.Rows(nCouIn)("DBC_UNIQUEID") = "NonRecoverableClaimSummery" Then
                         sbDashBoard.AppendLine("<div  class='LGBorder LGShadow LabDashBoard' style='margin-top:3px;height:77px;width:97.2%' id='" & dtDashBoard.Rows(nCouIn)("DB_CODE") & "'>")
                         sbDashBoard.AppendLine("<h1 title='" & dtDashBoard.Rows(nCouIn)("DBC_DASHBOARDNOTE") & "' style='width:99.2%'>" & dtDashBoard.Rows(nCouIn)("DBC_DISPLAYNAME") & "<br/>  </h1>")
+                    Else
+                        ' Panels of the main view get no container in this view.
+                        nCouIn = nCouIn + 1
+                        Continue While
                     End If
                     ' The container id follows the same "div" + DBC_UNIQUEID rule as the main
                     ' view, so the client load calls find their target the same way.

@@ -198,7 +198,7 @@ Partial Class Insurance_InsDashBoard
                     For j As Integer = 0 To dsINS.Rows.Count - 1
                         sb.Append("<td align='right' data-month='" & dsINS.Rows(j)(0).ToString & "'><p >" & dsINS.Rows(j)(1).ToString & "</p></td>")
                         TotalClm += Double.Parse(dsINS.Rows(j)(1))
-                        If count >= dsINS.Rows.Count Then
+                        If count > dsINS.Rows.Count Then
                             Exit For
                         End If
                         count = count + 1
@@ -283,7 +283,7 @@ Partial Class Insurance_InsDashBoard
                     End If
                     sb.Append("</tr>")
 
-                    If count >= dsINS.Rows.Count Then
+                    If count > dsINS.Rows.Count Then
                         Exit For
                     End If
                     count = count + 1
@@ -354,7 +354,7 @@ Partial Class Insurance_InsDashBoard
                     End If
                     sb.Append("</tr>")
 
-                    If count >= dsINS.Rows.Count Then
+                    If count > dsINS.Rows.Count Then
                         Exit For
                     End If
                     count = count + 1
