@@ -2,8 +2,8 @@
 -- this file each time.
 
 -- Settings: one hospital-settings row and the catalogue of the panels the page knows.
-CREATE TABLE IF NOT EXISTS hospital_settings (hms_path varchar(200) NOT NULL, ho_code varchar(20) NOT NULL, currency_code varchar(10) NOT NULL);
-INSERT INTO hospital_settings SELECT '/', 'HO1', 'AED' WHERE NOT EXISTS (SELECT 1 FROM hospital_settings);
+CREATE TABLE IF NOT EXISTS hospital_settings (hms_path varchar(200) NOT NULL, ho_code varchar(20) NOT NULL);
+INSERT INTO hospital_settings SELECT '/', 'HO1' WHERE NOT EXISTS (SELECT 1 FROM hospital_settings);
 
 CREATE TABLE IF NOT EXISTS dashboard_catalogue (db_code varchar(20) PRIMARY KEY, dbc_uniqueid varchar(50) NOT NULL UNIQUE, dbc_displayname varchar(100) NOT NULL, dbc_dashboardnote varchar(200) NOT NULL, graphdimension varchar(10) NOT NULL, graphtype varchar(20) NOT NULL, module varchar(10) NOT NULL);
 INSERT INTO dashboard_catalogue VALUES

@@ -31,13 +31,6 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         ''' <summary>
-        ''' The currency code setting.
-        ''' </summary>
-        Public Function GetCurrencyNot() As String
-            Return CStr(objDb.GetDataTable("SELECT currency_code FROM hospital_settings").Rows(0)(0))
-        End Function
-
-        ''' <summary>
         ''' A row per licence of the head office that had expired before the day of dDate.
         ''' </summary>
         Public Function GetHospitalExpiryalert(ByVal dDate As Date, ByVal sHoCode As String) As DataTable

@@ -22,19 +22,4 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return New HospitalSettingsDto With {.HmsPath = CStr(dt.Rows(0)("hms_path"))}
         End Function
     End Class
-
-    ''' <summary>
-    ''' The page creates it; none of its members is called here.
-    ''' </summary>
-    Public Class MenuBLL
-    End Class
-End Namespace
-
-Namespace Cylaza.Sysatro.CAS.Domain
-
-    ''' <summary>
-    ''' The page creates it; none of its members is called here.
-    ''' </summary>
-    Public Class EClaimRemittanceBLL
-    End Class
 End Namespace

@@ -28,10 +28,7 @@ Partial Public Class Insurance_InsDashBoard
         nFrom = 6
         tpano = 0
         nTo = 0
-        Dim tpa As String = ""
 
-        Dim sMenuDtls As New MenuBLL
-        Dim dtMenuDtls As New DataTable
         Dim nFlag As Integer = 0
         Dim objsettingsbll As New SettingsBLL
         Dim objHospitalSettingsDto As New HospitalSettingsDto
@@ -210,18 +207,10 @@ Partial Public Class Insurance_InsDashBoard
     Private Sub DrawDashboardIFRejection(GrpCode As Object, ModuleName As String, ByVal nDashpgCount As Integer)
         Dim dtDashBoard As DataTable = New InsuranceBLL().GetDashboardSettings(GrpCode, ModuleName)
         Dim nCouIn As Integer
-        Dim nTo As Integer, nFrom As Integer, tpano As Integer
         Dim sbDashBoard As StringBuilder = New StringBuilder()
         Dim sScript As String = ""
 
-        nFrom = 6
-        tpano = 0
-        nTo = 0
-        Dim tpa As String = ""
 
-        Dim sMenuDtls As New MenuBLL
-        Dim dtMenuDtls As New DataTable
-        Dim nFlag As Integer = 0
         Dim objsettingsbll As New SettingsBLL
         Dim objHospitalSettingsDto As New HospitalSettingsDto
         objHospitalSettingsDto = objsettingsbll.GetHospitalSettings
@@ -313,8 +302,8 @@ Partial Public Class Insurance_InsDashBoard
         ' The date range defaults to today for both ends. In a custom format "/" is replaced by
         ' the culture's date separator, so the text follows the installed UI culture's separator
         ' rather than always using a slash.
-        txtfrm.Value = DateTime.Now.ToString("dd/MM/yyyy", CultureInfo.InstalledUICulture) & ""
-        txtto.Value = DateTime.Now.ToString("dd/MM/yyyy", CultureInfo.InstalledUICulture) & ""
+        txtfrm.Value = DateTime.Now.ToString("dd/MM/yyyy", CultureInfo.InstalledUICulture)
+        txtto.Value = DateTime.Now.ToString("dd/MM/yyyy", CultureInfo.InstalledUICulture)
 
         ' The filter lists are bound on every call to this view, after the markup and load script
         ' are in place.

@@ -35,11 +35,8 @@ Partial Class Insurance_InsDashBoard
 	''' </summary>
 	<WebMethod()> _
 	Public Shared Function LoadPreapprovalChart(ByVal paramData As Dictionary(Of String, String)) As String
-		Dim dset As New DataTable
 		Dim objGen As New GenFunction
 		Dim objIBLL As New InsuranceBLL
-		Dim preApprovalbapproved As New DataTable
-		Dim preApprovalbRejected As New DataTable
 		Dim preApprovalb As New DataTable
 		Dim sb As New System.Text.StringBuilder
 		Dim fromDate, toDate As Date
@@ -194,18 +191,9 @@ Partial Class Insurance_InsDashBoard
 	''' </summary>
 	<WebMethod()> _
 	Public Shared Function LoadFilesChart(ByVal paramData As Dictionary(Of String, String)) As String
-		Dim dset As New DataTable
-		Dim dsetbapproved As New DataTable
-		Dim dsetNotApproved As New DataTable
-		Dim dsetBNotApproved As New DataTable
-		Dim dset1 As New DataTable
-		Dim dsetbRejected As New DataTable
-		Dim dsetBRejected1 As New DataTable
-		Dim dsetImportRequest As New DataTable
 		Dim dsetWaiting As New DataTable
 		Dim objGen As New GenFunction
 		Dim objIBLL As New InsuranceBLL
-		Dim interbRejected As New DataTable
 		Dim sb As New System.Text.StringBuilder
 		Dim fromDate, toDate As Date
 		Dim fromDateS As String = paramData("fromDate")
@@ -297,17 +285,9 @@ Partial Class Insurance_InsDashBoard
 	''' </summary>
 	<WebMethod()> _
 	Public Shared Function LoadRejectedChart(ByVal paramData As Dictionary(Of String, String)) As String
-		Dim dset As New DataTable
-		Dim dsetbapproved As New DataTable
-		Dim dsetbrejected As New DataTable
-		Dim dset1 As New DataTable
-		Dim dsetBRejected1 As New DataTable
 		Dim objGen As New GenFunction
 		Dim objIBLL As New InsuranceBLL
-		Dim interbrejected As New DataTable
 		Dim sb As New System.Text.StringBuilder
-		Dim modelImportValues As New ArrayList
-		Dim item As New ListItem
 		Dim fromDate, toDate As Date
 		Dim fromDateS As String = paramData("fromDate")
 		Dim toDateS As String = paramData("toDate")
@@ -360,7 +340,6 @@ Partial Class Insurance_InsDashBoard
 				Dim dtClaimNo As DataTable
 				If Not dtbrejected1 Is Nothing AndAlso dtbrejected1.Rows.Count > 0 Then
 					Dim total As Integer = dtbrejected1.Rows.Count
-					Dim resFalse As Integer = dtbrejected1.Select("REJ=0").Count
 
 					amtrejected = 0
 					amtCopay = 0

@@ -11,16 +11,10 @@ Partial Class Insurance_InsDashBoard
     Inherits System.Web.UI.Page
     <WebMethod()>
     Public Shared Function LoadEMRRejectionSummaryChart(paramData As Dictionary(Of String, String)) As String
-        Dim tempdt As New DataTable
         Dim _GenFun As New GenFunction
         Dim _loadPurchaseRequisitionBLL As Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         _loadPurchaseRequisitionBLL = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
-        Dim _DtAbstract As New DataTable
         Dim _DtReceived As New DataTable
-        Dim _DtAlreadyExp As New DataTable
-        Dim _DtApprove As New DataTable
-        Dim _DtRejected As New DataTable
-        Dim _DtFinalStatus As New DataTable
         Dim _strSql As New StringBuilder
         Dim _datePCR As DateTime
         Dim _fromDate As String
@@ -33,14 +27,9 @@ Partial Class Insurance_InsDashBoard
         Dim _LoadingDate As DateTime
         Dim _toDate As String
         Dim _type As String
-        Dim StatusArr As New ArrayList
-        Dim _status1 As New ListItem
         _fromDate = paramData("fromDate")
         _toDate = paramData("toDate")
         _type = paramData("type")
-        Dim _DtBilldetail As New DataTable
-        _DtBilldetail.Columns.Add("billno")
-        _DtBilldetail.Columns.Add("status")
         Dim TotalAmount, rejection, total As Object
         Try
             If _fromDate = "" Then
@@ -112,23 +101,17 @@ Partial Class Insurance_InsDashBoard
         Catch ex As Exception
             _GenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " & HttpContext.Current.Request.RawUrl(), ex, "", "")
         End Try
-        Dim Str As String = _strSql.ToString()
-        Return Str
+        Return _strSql.ToString()
     End Function
     <WebMethod()>
     Public Shared Function LoadSpecialityBasedRejectionChart(paramData As Dictionary(Of String, String)) As String
-        Dim tempdt As New DataTable
         Dim _GenFun As New GenFunction
         Dim _loadPurchaseRequisitionBLL As Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         _loadPurchaseRequisitionBLL = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim _DtApprove As New DataTable
-        Dim _DtRejected As New DataTable
-        Dim _DtFinalStatus As New DataTable
-        Dim _DtAbstract As New DataTable
         Dim _strSql As New StringBuilder
         Dim _datePCR As DateTime
         Dim _fromDate As String
-        Dim DoCode As String = ""
         Dim _LoadingDate As DateTime
         Dim _toDate As String
         Dim _type As String
@@ -155,7 +138,6 @@ Partial Class Insurance_InsDashBoard
             End If
 
             _DtApprove = _loadPurchaseRequisitionBLL.GetSpecialityRejection(_LoadingDate, _datePCR, Type)
-            Dim Currency As String = _loadPurchaseRequisitionBLL.GetCurrencyNot()
             _strSql.Append("<graph  xAxisName='From " & Format(_LoadingDate, "dd/MMM/yyyy") & " To " & Format(_datePCR, "dd/MMM/yyyy") & "' formatNumberScale='1'  yAxisName='Rejection'  showValues='0' labelDisplay='Rotate' slantLabels='1' baseFontSize='9'  >")
             If _DtApprove.Rows.Count > 0 Then
 
@@ -175,19 +157,14 @@ Partial Class Insurance_InsDashBoard
         Catch ex As Exception
             _GenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " & HttpContext.Current.Request.RawUrl(), ex, "", "")
         End Try
-        Dim Str As String = _strSql.ToString()
-        Return Str
+        Return _strSql.ToString()
     End Function
     <WebMethod()>
     Public Shared Function LoadRejectionDetailsChart(paramData As Dictionary(Of String, String)) As String
-        Dim tempdt As New DataTable
         Dim _GenFun As New GenFunction
         Dim _loadPurchaseRequisitionBLL As Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         _loadPurchaseRequisitionBLL = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim _DtApprove As New DataTable
-        Dim _DtRejected As New DataTable
-        Dim _DtFinalStatus As New DataTable
-        Dim _DtAbstract As New DataTable
         Dim _strSql As New StringBuilder
         Dim _datePCR As DateTime
         Dim _fromDate As String
@@ -253,7 +230,6 @@ Partial Class Insurance_InsDashBoard
             End If
 
             _DtApprove = _loadPurchaseRequisitionBLL.GetRejctiondetail(_LoadingDate, _datePCR, DoCode, Type, rejType, clinic, client, customer, denial)
-            Dim Currency As String = _loadPurchaseRequisitionBLL.GetCurrencyNot()
             _strSql.Append("<graph  xAxisName='From " & Format(_LoadingDate, "dd/MMM/yyyy") & " To " & Format(_datePCR, "dd/MMM/yyyy") & "' yAxisName='Rejection'  showValues='1' rotatevalues='1' placevaluesinside='0' labelDisplay='rotate' slantLabels='1' baseFontSize='9'  >")
             If _DtApprove.Rows.Count > 0 Then
 
@@ -282,8 +258,7 @@ Partial Class Insurance_InsDashBoard
         Catch ex As Exception
             _GenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " & HttpContext.Current.Request.RawUrl(), ex, "", "")
         End Try
-        Dim Str As String = _strSql.ToString()
-        Return Str
+        Return _strSql.ToString()
     End Function
 
 End Class

@@ -20,7 +20,6 @@ Partial Class Insurance_InsDashBoard
     Public Shared Function DrawDashboardIF(ByVal paramData As Dictionary(Of String, String)) As String
         Dim dtSettings As New DataTable
         Dim dt1 As DataTable
-        Dim strresult As String
         Dim objGenFun As New GenFunction()
         objGenFun.CheckSession()
 
@@ -30,12 +29,7 @@ Partial Class Insurance_InsDashBoard
             dtSettings = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL().GetDashboardSettings(dt1.Rows(0)("GRP_KEY"), "IN")
         End If
 
-        strresult = ""
-
-        Dim strbStr As New Text.StringBuilder()
-
-        Dim strPgLoad As String, strTemp As String = ""
-        strPgLoad = ""
+        Dim strTemp As String = ""
         ' Builds a comma list of enabled panels with a trailing comma; rows for both panels give
         ' "InitialRejectionDetails,FinalRejectionDetails,". Other IDs are ignored, and no matching
         ' rows give "".

@@ -38,14 +38,10 @@ Partial Class Insurance_InsDashBoard
     ''' </summary>
     <WebMethod()>
     Public Shared Function LoadReimbursment(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim objData1 As New DataTable
         Dim objGenFun As New GenFunction
         Dim strStartDt As Date
         Dim objDB As New InsuranceBLL
         Dim objDataVarify As New DataTable
-        Dim objDataCheck As New DataTable
-        Dim objDataClosed As New DataTable
-        Dim objDataAck As New DataTable
         Dim sXml As New StringBuilder
         Dim strEndDt As Date
         Dim sFromDate As String
@@ -54,9 +50,6 @@ Partial Class Insurance_InsDashBoard
         sFromDate = paramData("fromDate")
         Dim sToDate As String
         sToDate = paramData("toDate")
-        Dim ObjDataDis As New DataTable
-        Dim objDataReq As New DataTable
-        Dim ObjDataPayType As New DataTable
         Try
             ' A Nothing string compares equal to "" in Visual Basic, so a null value also falls
             ' back to today. The fallback uses the same day-first pattern that ConvertToDate is
@@ -79,7 +72,6 @@ Partial Class Insurance_InsDashBoard
             ' row count.
             objRequest = objDataVarify.Compute("sum(REQ)", "")
             If IsNothing(objRequest) = False Then
-                Dim objRequestText = objRequest
                 ' Only a positive total gets a link attribute, so an empty bar offers no
                 ' drill-down. Comparing the Object result with 0 needs late binding (Option Strict
                 ' Off).
@@ -131,9 +123,7 @@ Partial Class Insurance_InsDashBoard
         End Try
         ' This is returned even after a logged failure, and the caller gets whatever was appended
         ' before the exception.
-        Dim strval As String
-        strval = sXml.ToString()
-        Return strval
+        Return sXml.ToString()
     End Function
     ''' <summary>
     ''' Page method for the procedure pre-authorisation chart. It takes the same fromDate and toDate
@@ -142,12 +132,10 @@ Partial Class Insurance_InsDashBoard
     ''' </summary>
     <WebMethod()>
     Public Shared Function LoadProcedureChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim objData1 As New DataTable
         Dim objGenFun As New GenFunction
         Dim strStartDt As Date
         Dim objDB As New InsuranceBLL
         Dim objDataVarify As New DataTable
-        Dim objDataCheck As New DataTable
         Dim objDataClosed As New DataTable
         Dim objDataAck As New DataTable
         Dim sXml As New StringBuilder
@@ -156,9 +144,6 @@ Partial Class Insurance_InsDashBoard
         sFromDate = paramData("fromDate")
         Dim sToDate As String
         sToDate = paramData("toDate")
-        Dim ObjDataDis As New DataTable
-        Dim objDataReq As New DataTable
-        Dim ObjDataPayType As New DataTable
         Try
             If sFromDate = "" Then sFromDate = Format(DateTime.Now, "dd/MM/yyyy")
             If sToDate = "" Then sToDate = Format(DateTime.Now, "dd/MM/yyyy")
@@ -174,8 +159,6 @@ Partial Class Insurance_InsDashBoard
             ' that reason the else branch is what draws a zero bar.
             RowVerify = objDataClosed.Select("INC_CLOSE='N'")
             If IsNothing(RowVerify) = False Then
-                Dim count As Integer
-                count = RowVerify.Count
                 If RowVerify.Count > 0 Then
                     sXml.Append("<set color='008ee4' name='Pending'   value='" & RowVerify.Count & "' toolText='Pending' showName='0' link='j-yourfunctionname3-pendingpDashBoard' />")
                 Else
@@ -270,9 +253,7 @@ Partial Class Insurance_InsDashBoard
         Catch ex As Exception
             objGenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
-        Dim strval As String
-        strval = sXml.ToString()
-        Return strval
+        Return sXml.ToString()
     End Function
 
 
@@ -282,15 +263,11 @@ Partial Class Insurance_InsDashBoard
     ''' </summary>
     <WebMethod()>
     Public Shared Function LoadSurgeryChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim objData1 As New DataTable
         Dim objGenFun As New GenFunction
         Dim strStartDt As Date
         Dim objDB As New InsuranceBLL
         Dim objDatActi As New DataTable
         Dim objDataProc As New DataTable
-        Dim objDataSel As New DataTable
-        Dim objDataSent As New DataTable
-        Dim objDataClosed As New DataTable
         Dim sXml As New StringBuilder
         Dim strEndDt As Date
         Dim sFromDate As String
@@ -398,8 +375,6 @@ Partial Class Insurance_InsDashBoard
         Catch ex As Exception
             objGenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
-        Dim strval As String
-        strval = sXml.ToString()
-        Return strval
+        Return sXml.ToString()
     End Function
 End Class

@@ -15,22 +15,18 @@ Partial Class Insurance_InsDashBoard
 
         ' Returns a two-bar chart of held submission and resubmission bill counts for the date
         ' range, company and TPA code. Each bar's value is the number of rows returned.
-        Dim dt As New DataTable
         Dim objGen As New GenFunction
 
         Dim fromDate As Date
         Dim toDate As Date
         Dim fromDt As String
         Dim toDt As String
-        Dim result As String
 
         Dim Company As String
         Dim TpaCode As String
         Dim objBll As New InsuranceBLL
         Dim SubeClaimBills As New DataTable
         Dim resSubeClaimBills As New DataTable
-        Dim objSubDt As New DataTable
-        Dim objResSubDt As New DataTable
         Dim strXml As New StringBuilder
         Dim rCount As Integer
         Dim resSubCount As Integer
@@ -93,8 +89,7 @@ Partial Class Insurance_InsDashBoard
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
-        result = strXml.ToString()
-        Return result
+        Return strXml.ToString()
     End Function
 
     ''' <summary>
@@ -105,16 +100,12 @@ Partial Class Insurance_InsDashBoard
     Public Shared Function LoadReSubmissionBillsChart(ByVal paramData As Dictionary(Of String, String)) As String
         ' Builds a total bill bar (sum of BILLCOUNT) and a submitted amount bar (sum of SubAmt)
         ' over the date range only. Company and TPA code are not read here.
-        Dim dt As New DataTable
         Dim objGen As New GenFunction
         Dim fromDate As Date
         Dim toDate As Date
         Dim fromDt As String
         Dim toDt As String
-        Dim result As String
         Dim objBll As New InsuranceBLL
-        Dim objClaimBLL As New EClaimRemittanceBLL
-        Dim SubeClaimBills As New DataTable
         Dim objDt As New DataTable
         Dim strXml As New StringBuilder
         Dim total As Object
@@ -201,9 +192,7 @@ Partial Class Insurance_InsDashBoard
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
-        result = strXml.ToString()
-
-        Return result
+        Return strXml.ToString()
 
 
     End Function
@@ -217,25 +206,15 @@ Partial Class Insurance_InsDashBoard
 
         ' Builds bars for resubmitted files, their net amount and their claim count, all taken
         ' from uploaded-file rows.
-        Dim dt As New DataTable
         Dim objGen As New GenFunction
         Dim fromDate As Date
         Dim toDate As Date
         Dim fromDt As String
         Dim toDt As String
 
-        Dim result As String
         Dim objBll As New InsuranceBLL
-        Dim ReSubSeClaimBills As New DataTable
 
         Dim objDt As New DataTable
-        Dim objDtObManual As New DataTable
-        Dim objDtObAuto As New DataTable
-        Dim objDtOb As New DataTable
-        Dim objRemitDt As New DataTable
-        Dim objDebitNoteDt As New DataTable
-        Dim objSubDt As New DataTable
-        Dim objResSubDt As New DataTable
         Dim strXml As New StringBuilder
 
         fromDt = paramData.Item("fromDate")
@@ -333,9 +312,7 @@ Partial Class Insurance_InsDashBoard
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
-        result = strXml.ToString()
-
-        Return result
+        Return strXml.ToString()
 
     End Function
 
@@ -348,21 +325,16 @@ Partial Class Insurance_InsDashBoard
 
         ' Builds one bar per denial code with its rejected amount, plus a Total bar linked to all
         ' codes.
-        Dim dt As New DataTable
         Dim objGen As New GenFunction
         Dim fromDate As Date
         Dim toDate As Date
         Dim fromDt As String
         Dim toDt As String
-        Dim result As String
 
         Dim reason As String
         Dim objBll As New InsuranceBLL
-        Dim ReSubSeClaimBills As New DataTable
 
         Dim objDt As New DataTable
-        Dim objRemitDt As New DataTable
-        Dim objDebitNoteDt As New DataTable
         Dim strXml As New StringBuilder
         fromDt = paramData.Item("fromDate")
         toDt = paramData.Item("toDate")
@@ -401,7 +373,6 @@ Partial Class Insurance_InsDashBoard
             End If
 
             objDt = objBll.GetEMRRejctiondetail(fromDate, toDate, reason, DORemit)
-            Dim currency As String = objBll.GetCurrencyNot()
 
 
 
@@ -437,9 +408,7 @@ Partial Class Insurance_InsDashBoard
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
-        result = strXml.ToString()
-
-        Return result
+        Return strXml.ToString()
 
     End Function
 End Class

@@ -10,13 +10,9 @@ Partial Class Insurance_InsDashBoard
 
     <WebMethod()>
     Public Shared Function LoadRejectionTrendDetailsChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim objDS As New DataTable
         Dim objGenFun As New GenFunction
         Dim objInsBLL As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
-        Dim dsInsdata As New DataTable
-        Dim dsOINS As New DataTable
         Dim dsINS As New DataTable
-        Dim dsDNall As New DataTable
         Dim sb As New Text.StringBuilder
         Dim fromDate, ToDate As DateTime
         Dim strFromDate As String = paramData("fromDate")
@@ -47,7 +43,6 @@ Partial Class Insurance_InsDashBoard
             If fromDate > ToDate Then
                 Throw New Exception("From Date cannot be greater than To Date")
             End If
-            Dim custnames As String
             If strType = "Remittance" Then
                 strRemType = "REM"
             Else
@@ -82,7 +77,6 @@ Partial Class Insurance_InsDashBoard
             ElseIf rejtype = "Final" Then
                 dsINS = objInsBLL.GetFinalRejctionTrenddetail(fromDate, ToDate, docode, strRemType, rejtype, module1, clinic, cust1, denial, Amountline)
             End If
-            Dim CurCode As String = objInsBLL.GetCurrencyNot()
             Dim avg As Double = 0.0
             Dim cnt As Integer = 0
             Dim value As Double = 0.0
@@ -96,7 +90,7 @@ Partial Class Insurance_InsDashBoard
                     ElseIf rejtype = "Final" Then
                         sb.Append("<set color='#2E86C1' name='" & txtDate & "'  value='" & value & "' toolText='" & value & "%' showName='0' link='j-LoadingRejectionReasonReport-RejectionT-" + rejtype + "-" + dr("remdate").ToString.Trim + "'  />")
                     End If
-                    avg += Double.Parse(value)
+                    avg += value
                     cnt += 1
                 Next
                 Dim avgstr As String
@@ -115,15 +109,11 @@ Partial Class Insurance_InsDashBoard
     End Function
     <WebMethod()>
     Public Shared Function LoadNonRecoverableClaimSummery(paramData As Dictionary(Of String, String)) As Dictionary(Of String, String)
-        Dim objDS As New DataTable
-        Dim HtmlTextBoxText As New StringBuilder()
         Dim objGenFun As New GenFunction
         Dim objInsBLL As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
         Dim dsINS As New DataTable
 
         Dim sb As New StringBuilder
-        Dim sb1 As New StringBuilder
-        Dim sbH As New StringBuilder
 
         Dim FromDate As DateTime
         Dim ToDate As DateTime
@@ -408,12 +398,8 @@ Partial Class Insurance_InsDashBoard
         If (Not IsNothing(dsGrp) AndAlso dsGrp.Rows.Count > 0) Then
             dsSettings = (New Cylaza.Mediware.CAS.Domain.InsuranceBLL).GetDashboardSettings(dsGrp.Rows(0)("GRP_KEY"), "IN")
         End If
-        Dim strResult As String = ""
-        Dim sbNew As New StringBuilder
 
-        Dim StrPFilter As String = ""
         Dim StrPFilterNew As String = ""
-        Dim count As Integer = 0
 
         If Not IsNothing(dsSettings) Then
             For i As Integer = 0 To dsSettings.Rows.Count - 1
@@ -450,7 +436,6 @@ Partial Class Insurance_InsDashBoard
             Next
         End If
 
-        strResult = StrPFilterNew
-        Return strResult
+        Return StrPFilterNew
     End Function
 End Class
