@@ -291,10 +291,10 @@ Partial Class Insurance_InsDashBoard
 		Dim fromDate, toDate As Date
 		Dim fromDateS As String = paramData("fromDate")
 		Dim toDateS As String = paramData("toDate")
-		Dim dtbRequested As DataRow()
+		Dim dtbFullyRejected As DataRow()
 		Dim dtbApproved As DataRow()
-		Dim dtbRejected As DataTable
-		Dim dtbrejected1 As DataTable
+		Dim dtbBillSummary As DataTable
+		Dim dtbBillRows As DataTable
 		Dim dtbPartiallyPaid As DataRow()
 		Dim dtbmain As New DataTable
 		Dim strStutus As String
@@ -319,47 +319,47 @@ Partial Class Insurance_InsDashBoard
 				Throw New Exception("From Date cannot be greater than To Date")
 			End If
 
-			dtbRejected = objIBLL.GetEClaimBIllSummary(fromDate, toDate, "", "")
+			dtbBillSummary = objIBLL.GetEClaimBIllSummary(fromDate, toDate, "", "")
 
 
 			' Distinct bill numbers, one entry per bill. Rows with BILLNO A, A, B give {A, B}, so
 			' a bill with several rows is classified once.
-			Dim billCount As Object() = (From row As DataRow In dtbRejected.DefaultView.ToTable(True, "BILLNO").Rows Select row("BILLNO")).ToArray
+			Dim billNos As Object() = (From row As DataRow In dtbBillSummary.DefaultView.ToTable(True, "BILLNO").Rows Select row("BILLNO")).ToArray
 
 			strStutus = ""
 
-			Dim amtrejected As Integer = 0
-			Dim amtCopay As Integer = 0
+			Dim unrejectedRows As Integer = 0
+			Dim unpaidRows As Integer = 0
 
-			For k As Integer = 0 To billCount.Length - 1
-				' Every value in billCount comes from this same table, so this Select always
+			For k As Integer = 0 To billNos.Length - 1
+				' Every value in billNos comes from this same table, so this Select always
 				' matches at least one row and CopyToDataTable, which throws on an empty source,
 				' gets input.
-				dtbrejected1 = dtbRejected.Select("BILLNO='" & billCount(k) & "'").CopyToDataTable
+				dtbBillRows = dtbBillSummary.Select("BILLNO='" & billNos(k) & "'").CopyToDataTable
 
 				Dim dtClaimNo As DataTable
-				If Not dtbrejected1 Is Nothing AndAlso dtbrejected1.Rows.Count > 0 Then
-					Dim total As Integer = dtbrejected1.Rows.Count
+				If Not dtbBillRows Is Nothing AndAlso dtbBillRows.Rows.Count > 0 Then
+					Dim total As Integer = dtbBillRows.Rows.Count
 
-					amtrejected = 0
-					amtCopay = 0
+					unrejectedRows = 0
+					unpaidRows = 0
 					' Reset for each bill so one bill's row counts never carry into the next
 					' bill's status.
-					If dtbrejected1.Select("REJ=0").Count > 0 Then
-						dtClaimNo = dtbrejected1.Select("REJ=0").CopyToDataTable
-						amtrejected = dtClaimNo.Rows.Count
+					If dtbBillRows.Select("REJ=0").Count > 0 Then
+						dtClaimNo = dtbBillRows.Select("REJ=0").CopyToDataTable
+						unrejectedRows = dtClaimNo.Rows.Count
 					End If
-					If dtbrejected1.Select("COPAY=0").Count > 0 Then
-						dtClaimNo = dtbrejected1.Select("COPAY=0").CopyToDataTable
-						amtCopay = dtClaimNo.Rows.Count
+					If dtbBillRows.Select("COPAY=0").Count > 0 Then
+						dtClaimNo = dtbBillRows.Select("COPAY=0").CopyToDataTable
+						unpaidRows = dtClaimNo.Rows.Count
 					End If
 					' Fully paid is tested first, so a bill whose rows all have REJ=0 and also all
 					' have COPAY=0 counts as fully paid. Example with 3 rows: REJ 0,0,0 gives
 					' fully paid; REJ 0,4,0 with COPAY 0,0,0 gives fully rejected; REJ 0,4,0 with
 					' COPAY 0,2,0 gives partially paid.
-					If total = amtrejected Then
+					If total = unrejectedRows Then
 						strStutus = "fully paid"
-					ElseIf amtCopay = total Then
+					ElseIf unpaidRows = total Then
 						strStutus = "fully rejected"
 					Else
 						strStutus = "partially paid"
@@ -368,7 +368,7 @@ Partial Class Insurance_InsDashBoard
 					' The status text must match the filters used below character for character,
 					' or the bill drops out of every bar while still counting in the total.
 					Dim dr As DataRow = dtbmain.NewRow
-					dr("billno") = billCount(k)
+					dr("billno") = billNos(k)
 					dr("status") = strStutus
 					dtbmain.Rows.Add(dr)
 
@@ -381,7 +381,7 @@ Partial Class Insurance_InsDashBoard
 
 			' Counts distinct bills, and each bill gets exactly one status row in dtbmain, so this
 			' total equals fully paid plus fully rejected plus partially paid.
-			Dim total1 As Integer = billCount.Count
+			Dim total1 As Integer = billNos.Count
 
 			If Not IsNothing(total1) Then
 				If total1 > 0 Then
@@ -402,15 +402,15 @@ Partial Class Insurance_InsDashBoard
 				sb.Append("<set color='FFA500' name='Fully paid'  value='" & dtbApproved.Count & "' toolText='Fully Bills' showName='0' />")
 			End If
 
-			dtbRequested = dtbmain.Select("status='fully rejected'")
-			If IsNothing(dtbRequested) = False Then
-				If dtbRequested.Count > 0 Then
-					sb.Append("<set color='990033' name='Fully rejected'  value='" & dtbRequested.Count & "' toolText='Fully rejected' showName='0' />")
+			dtbFullyRejected = dtbmain.Select("status='fully rejected'")
+			If IsNothing(dtbFullyRejected) = False Then
+				If dtbFullyRejected.Count > 0 Then
+					sb.Append("<set color='990033' name='Fully rejected'  value='" & dtbFullyRejected.Count & "' toolText='Fully rejected' showName='0' />")
 				Else
-					sb.Append("<set color='990033' name='Fully rejected'  value='" & dtbRequested.Count & "' toolText='Fully rejected' showName='0' />")
+					sb.Append("<set color='990033' name='Fully rejected'  value='" & dtbFullyRejected.Count & "' toolText='Fully rejected' showName='0' />")
 				End If
 			Else
-				sb.Append("<set color='990033' name='Fully rejected'  value='" & dtbRequested.Count & "' toolText='Fully rejected' showName='0' />")
+				sb.Append("<set color='990033' name='Fully rejected'  value='" & dtbFullyRejected.Count & "' toolText='Fully rejected' showName='0' />")
 			End If
 
 			dtbPartiallyPaid = dtbmain.Select("status='partially paid'")

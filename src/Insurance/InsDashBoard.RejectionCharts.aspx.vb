@@ -12,11 +12,11 @@ Partial Class Insurance_InsDashBoard
     <WebMethod()>
     Public Shared Function LoadEMRRejectionSummaryChart(paramData As Dictionary(Of String, String)) As String
         Dim _GenFun As New GenFunction
-        Dim _loadPurchaseRequisitionBLL As Cylaza.Sysatro.CAS.Domain.InsuranceBLL
-        _loadPurchaseRequisitionBLL = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+        Dim _InsuranceBLL As Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+        _InsuranceBLL = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim _DtReceived As New DataTable
         Dim _strSql As New StringBuilder
-        Dim _datePCR As DateTime
+        Dim _dateTo As DateTime
         Dim _fromDate As String
         Dim DoCode As String = ""
         If IsNothing(HttpContext.Current.Request.Item("DoCode")) Then
@@ -24,7 +24,7 @@ Partial Class Insurance_InsDashBoard
         Else
             DoCode = HttpContext.Current.Request.Item("DoCode").ToString
         End If
-        Dim _LoadingDate As DateTime
+        Dim _dateFrom As DateTime
         Dim _toDate As String
         Dim _type As String
         _fromDate = paramData("fromDate")
@@ -38,9 +38,9 @@ Partial Class Insurance_InsDashBoard
             If _toDate = "" Then
                 _toDate = Format(DateTime.Now, "dd/MM/yyyy")
             End If
-            _GenFun.ConvertToDate(_fromDate, _LoadingDate, "dd/MM/yyyy")
-            _GenFun.ConvertToDate(_toDate, _datePCR, "dd/MM/yyyy")
-            If _LoadingDate > _datePCR Then
+            _GenFun.ConvertToDate(_fromDate, _dateFrom, "dd/MM/yyyy")
+            _GenFun.ConvertToDate(_toDate, _dateTo, "dd/MM/yyyy")
+            If _dateFrom > _dateTo Then
                 Throw New Exception("From Date cannot be greater than To Date")
             End If
             Dim Type As String
@@ -49,8 +49,8 @@ Partial Class Insurance_InsDashBoard
             Else
                 Type = "BIL"
             End If
-            _DtReceived = _loadPurchaseRequisitionBLL.GetEMRRejctionSummary(_LoadingDate, _datePCR, DoCode, Type)
-            _strSql.Append("<graph xAxisName='From " & Format(_LoadingDate, "dd/MMM/yyyy") & " To " & Format(_datePCR, "dd/MMM/yyyy") & "' yAxisName='Amount' labelDisplay='wrap' plotSpacePercent='35' baseFontSize='9' >")
+            _DtReceived = _InsuranceBLL.GetEMRRejctionSummary(_dateFrom, _dateTo, DoCode, Type)
+            _strSql.Append("<graph xAxisName='From " & Format(_dateFrom, "dd/MMM/yyyy") & " To " & Format(_dateTo, "dd/MMM/yyyy") & "' yAxisName='Amount' labelDisplay='wrap' plotSpacePercent='35' baseFontSize='9' >")
 
             If _DtReceived.Rows.Count > 0 Then
                 TotalAmount = _DtReceived.Compute("SUM(Netamount)", "")
@@ -106,13 +106,13 @@ Partial Class Insurance_InsDashBoard
     <WebMethod()>
     Public Shared Function LoadSpecialityBasedRejectionChart(paramData As Dictionary(Of String, String)) As String
         Dim _GenFun As New GenFunction
-        Dim _loadPurchaseRequisitionBLL As Cylaza.Sysatro.CAS.Domain.InsuranceBLL
-        _loadPurchaseRequisitionBLL = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+        Dim _InsuranceBLL As Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+        _InsuranceBLL = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim _DtApprove As New DataTable
         Dim _strSql As New StringBuilder
-        Dim _datePCR As DateTime
+        Dim _dateTo As DateTime
         Dim _fromDate As String
-        Dim _LoadingDate As DateTime
+        Dim _dateFrom As DateTime
         Dim _toDate As String
         Dim _type As String
         _fromDate = paramData("fromDate")
@@ -125,9 +125,9 @@ Partial Class Insurance_InsDashBoard
             If _toDate = "" Then
                 _toDate = Format(DateTime.Now, "dd/MM/yyyy")
             End If
-            _GenFun.ConvertToDate(_fromDate, _LoadingDate, "dd/MM/yyyy")
-            _GenFun.ConvertToDate(_toDate, _datePCR, "dd/MM/yyyy")
-            If _LoadingDate > _datePCR Then
+            _GenFun.ConvertToDate(_fromDate, _dateFrom, "dd/MM/yyyy")
+            _GenFun.ConvertToDate(_toDate, _dateTo, "dd/MM/yyyy")
+            If _dateFrom > _dateTo Then
                 Throw New Exception("From Date cannot be greater than To Date")
             End If
             Dim Type As String
@@ -137,8 +137,8 @@ Partial Class Insurance_InsDashBoard
                 Type = "BIL"
             End If
 
-            _DtApprove = _loadPurchaseRequisitionBLL.GetSpecialityRejection(_LoadingDate, _datePCR, Type)
-            _strSql.Append("<graph  xAxisName='From " & Format(_LoadingDate, "dd/MMM/yyyy") & " To " & Format(_datePCR, "dd/MMM/yyyy") & "' formatNumberScale='1'  yAxisName='Rejection'  showValues='0' labelDisplay='Rotate' slantLabels='1' baseFontSize='9'  >")
+            _DtApprove = _InsuranceBLL.GetSpecialityRejection(_dateFrom, _dateTo, Type)
+            _strSql.Append("<graph  xAxisName='From " & Format(_dateFrom, "dd/MMM/yyyy") & " To " & Format(_dateTo, "dd/MMM/yyyy") & "' formatNumberScale='1'  yAxisName='Rejection'  showValues='0' labelDisplay='Rotate' slantLabels='1' baseFontSize='9'  >")
             If _DtApprove.Rows.Count > 0 Then
 
                 For Each ROW1 As DataRow In _DtApprove.Rows
@@ -162,13 +162,13 @@ Partial Class Insurance_InsDashBoard
     <WebMethod()>
     Public Shared Function LoadRejectionDetailsChart(paramData As Dictionary(Of String, String)) As String
         Dim _GenFun As New GenFunction
-        Dim _loadPurchaseRequisitionBLL As Cylaza.Sysatro.CAS.Domain.InsuranceBLL
-        _loadPurchaseRequisitionBLL = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+        Dim _InsuranceBLL As Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+        _InsuranceBLL = New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim _DtApprove As New DataTable
         Dim _strSql As New StringBuilder
-        Dim _datePCR As DateTime
+        Dim _dateTo As DateTime
         Dim _fromDate As String
-        Dim _LoadingDate As DateTime
+        Dim _dateFrom As DateTime
         Dim _toDate As String
         Dim rejType As String
         Dim _type As String
@@ -196,9 +196,9 @@ Partial Class Insurance_InsDashBoard
             If _toDate = "" Then
                 _toDate = Format(DateTime.Now, "dd/MM/yyyy")
             End If
-            _GenFun.ConvertToDate(_fromDate, _LoadingDate, "dd/MM/yyyy")
-            _GenFun.ConvertToDate(_toDate, _datePCR, "dd/MM/yyyy")
-            If _LoadingDate > _datePCR Then
+            _GenFun.ConvertToDate(_fromDate, _dateFrom, "dd/MM/yyyy")
+            _GenFun.ConvertToDate(_toDate, _dateTo, "dd/MM/yyyy")
+            If _dateFrom > _dateTo Then
                 Throw New Exception("From Date cannot be greater than To Date")
             End If
             Dim Type As String
@@ -229,8 +229,8 @@ Partial Class Insurance_InsDashBoard
                 client = client.Insert(len, "'")
             End If
 
-            _DtApprove = _loadPurchaseRequisitionBLL.GetRejctiondetail(_LoadingDate, _datePCR, DoCode, Type, rejType, clinic, client, customer, denial)
-            _strSql.Append("<graph  xAxisName='From " & Format(_LoadingDate, "dd/MMM/yyyy") & " To " & Format(_datePCR, "dd/MMM/yyyy") & "' yAxisName='Rejection'  showValues='1' rotatevalues='1' placevaluesinside='0' labelDisplay='rotate' slantLabels='1' baseFontSize='9'  >")
+            _DtApprove = _InsuranceBLL.GetRejctiondetail(_dateFrom, _dateTo, DoCode, Type, rejType, clinic, client, customer, denial)
+            _strSql.Append("<graph  xAxisName='From " & Format(_dateFrom, "dd/MMM/yyyy") & " To " & Format(_dateTo, "dd/MMM/yyyy") & "' yAxisName='Rejection'  showValues='1' rotatevalues='1' placevaluesinside='0' labelDisplay='rotate' slantLabels='1' baseFontSize='9'  >")
             If _DtApprove.Rows.Count > 0 Then
 
                 For Each ROW1 As DataRow In _DtApprove.Rows
